@@ -1,0 +1,104 @@
+Imports System.Text.RegularExpressions
+Imports System.Threading
+Imports bootleg_gba_sav
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class DropForm
+    Inherits Form1
+
+    Public Sub Drop(file As String)
+        OnDragDrop(New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {file}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
+    End Sub
+
+End Class
+
+Public Class FormTests
+    Implements IDisposable
+
+    Private Const Done As String = vbNewLine & "Pending further use."
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Private ReadOnly form As DropForm
+    Private shownMessage As String
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        form = New DropForm()
+        form.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Dispose()
+        Directory.Delete(folder, True)
+    End Sub
+
+    ' Filler bytes, with every 4 KiB block of each area carrying the same word at 4088 and 0 at
+    ' 4094; a half area has both 8-byte runs at 0x10000 and 0x10010 all 0xFF.
+    Private Function Image(name As String, size As Integer, areas As Integer(), Optional half As Integer = -1) As String
+        Dim data(size - 1) As Byte
+        For i As Integer = 0 To size - 1
+            data(i) = CByte(i Mod 251)
+        Next
+        For Each area As Integer In areas
+            For block As Integer = area To area + 131071 Step 4096
+                data(block + 4088) = &H34 : data(block + 4089) = &H12
+                data(block + 4094) = 0 : data(block + 4095) = 0
+            Next
+        Next
+        If half >= 0 Then
+            For i As Integer = 0 To 7
+                data(half + 65536 + i) = 255 : data(half + 65552 + i) = 255
+            Next
+        End If
+        Dim file As String = Path.Combine(folder, name)
+        IO.File.WriteAllBytes(file, data)
+        Return file
+    End Function
+
+    ' Answers the next modal dialog from a timer: the file name, if any, then its accept button.
+    Private Sub Answer(Optional file As String = Nothing)
+        Dim timer As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler timer.Tick,
+            Sub()
+                Dim dialog As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+                If dialog Is form Then Return
+                timer.Stop()
+                If file IsNot Nothing Then dialog.ActiveControl.Text = file
+                shownMessage = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(dialog)
+                dialog.AcceptButton.PerformClick()
+            End Sub
+        timer.Start()
+    End Sub
+
+    Private Sub Search(file As String)
+        form.Drop(file)
+        AwaitSearch()
+    End Sub
+
+    Private Sub AwaitSearch()
+        Dim until As Date = Now.AddSeconds(60)
+        While Not Control("OpenButton").Enabled AndAlso Now < until
+            Application.DoEvents()
+        End While
+    End Sub
+
+    Private Function Control(name As String) As Control
+        Return form.Controls(name)
+    End Function
+
+    Private Function Slice(data As Byte(), start As Integer, length As Integer) As Byte()
+        Dim part(length - 1) As Byte
+        Array.Copy(data, start, part, 0, length)
+        Return part
+    End Function
+
+    <Fact>
+    Public Sub StartShowsVersionAndDisablesExtractAndInject()
+        Assert.Equal("ver-2.0.2", Control("versionlabel").Text)
+        Assert.Equal("System Not Used", Control("Label1").Text)
+        Assert.False(Control("ExtractB").Enabled)
+        Assert.False(Control("InjectB").Enabled)
+    End Sub
+
+End Class
