@@ -66,8 +66,8 @@ Public Class Form1
         Me.AllowDrop = True
         Me.CenterToScreen()
         Label1.Text = "System Not Used"
-        ' task1 and task2 touch controls from thread-pool threads, and that relies on this check
-        ' being off.
+        ' task1 and task2 read controls from thread-pool threads, and that relies on this check
+        ' being off; their writes to controls go through Invoke.
         Control.CheckForIllegalCrossThreadCalls = False
 
     End Sub
@@ -245,14 +245,17 @@ Public Class Form1
                     ' The three matching words sit in the blocks starting 12288, 8192 and 4096
                     ' bytes back, so the save starts three 4 KiB blocks before this boundary.
                     ' Example: a match at 0x43000 records 0x40000, and the scan resumes at
-                    ' 0x60000.
+                    ' 0x60000, with the block that starts there as its first read; the two older
+                    ' words are cleared so the next match needs three blocks past the save.
                     savedata(savecount) = byterotator - 12288
                     If byterotator - 12288 + 131072 < datasize Then
-                        byterotator = byterotator - 12288 + 131072 - 1
+                        byterotator = byterotator - 12288 + 131072
+                        savevalue2 = 0
+                        savevalue3 = 0
                     Else
                         ' task1 stops when it sees this exact text, so the label is also the stop
                         ' signal between the two.
-                        Label1.Text = "File size reached."
+                        Invoke(Sub() Label1.Text = "File size reached.")
                         Exit Sub
                     End If
                     savecount += 1
@@ -277,7 +280,7 @@ Public Class Form1
                     If byterotator + 131072 < datasize Then
                         byterotator = byterotator + 131072 - 1
                     Else
-                        Label1.Text = "File size reached."
+                        Invoke(Sub() Label1.Text = "File size reached.")
                         Exit Sub
                     End If
                     savecount += 1
@@ -498,11 +501,11 @@ Public Class Form1
 
     Async Function task1() As Task
 
-        ProgressBar1.Maximum = datasize - 1
+        Invoke(Sub() ProgressBar1.Maximum = datasize - 1)
 
         ' byterotator is the form field that operations also moves, so jumping past a found save
-        ' changes where this loop resumes; Next then adds 1, which is why operations sets it one
-        ' byte short.
+        ' changes where this loop resumes; operations sets it to the save's end, and the next
+        ' boundary sampled reads the block that starts there.
         For byterotator = 0 To datasize - 1
 
 
@@ -513,7 +516,7 @@ Public Class Form1
                     Try
                         ' The bar can go past its maximum here; the exception is swallowed so the
                         ' scan keeps going.
-                        ProgressBar1.Value += 4096
+                        Invoke(Sub() ProgressBar1.Value += 4096)
                     Catch ex As Exception
                     End Try
 
@@ -524,7 +527,7 @@ Public Class Form1
                 End If
             Else
                 Try
-                    ProgressBar1.Value += 1
+                    Invoke(Sub() ProgressBar1.Value += 1)
                 Catch ex As Exception
                 End Try
                 operations(1)
@@ -594,7 +597,7 @@ Public Class Form1
                         saveoffsets(savedata_search) = savedata(savedata_search)
                         ' Offsets are shown as 7 hex digits. Example: 0x20000 is shown as
                         ' 0x0020000.
-                        FoundLabel.Text &= "0x" & Hex(saveoffsets(savedata_search)).PadLeft(7, "0"c) & ", "
+                        Invoke(Sub() FoundLabel.Text &= "0x" & Hex(saveoffsets(savedata_search)).PadLeft(7, "0"c) & ", ")
                     End If
                 Next
             Else

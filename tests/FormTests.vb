@@ -101,4 +101,45 @@ Public Class FormTests
         Assert.False(Control("InjectB").Enabled)
     End Sub
 
+    <Fact>
+    Public Sub OpenButtonListsTheSaveAreasOnly()
+        Answer(Image("game.gba", 1048576, {&H40000, &HA0000}))
+        DirectCast(Control("OpenButton"), Button).PerformClick()
+        AwaitSearch()
+
+        Assert.Equal("2 save(s) found: 0x0040000, 0x00A0000.", Control("FoundLabel").Text)
+        Assert.Equal("Loading done!" & Done, Control("Label1").Text)
+        Assert.True(Control("ExtractB").Enabled)
+        Assert.True(Control("InjectB").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub DropListsAreasBackToBackAndAtTheEnd()
+        Search(Image("game.bin", 1048576, {&H40000, &H60000, &HE0000}))
+
+        Assert.Equal("3 save(s) found: 0x0040000, 0x0060000, 0x00E0000.", Control("FoundLabel").Text)
+        Assert.Equal("Loading done!" & Done, Control("Label1").Text)
+    End Sub
+
+    <Fact>
+    Public Sub ImageWithoutAreasFindsNone()
+        Search(Image("game.gba", 524288, {}))
+
+        Assert.Equal("Save(s) found: None.", Control("FoundLabel").Text)
+        Assert.Equal("No saves found!" & Done, Control("Label1").Text)
+        Assert.False(Control("ExtractB").Enabled)
+        Assert.False(Control("InjectB").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub DroppedSaveIsRefused()
+        Search(Image("game.gba", 262144, {0}))
+        Answer()
+        form.Drop(Path.Combine(folder, "game.sav"))
+
+        Assert.Equal("Drag in an appropriate .gba or .bin!", shownMessage)
+        Assert.False(Control("ExtractB").Enabled)
+        Assert.False(Control("InjectB").Enabled)
+    End Sub
+
 End Class
