@@ -119,10 +119,6 @@ Public Class Form1
                 Label1.Text = ""
                 file_name_in = OpenFileDialog1.FileName
 
-                For y1 As Integer = 0 To 7
-                    saveoffsets(y1) = 0
-                    halfpatched(y1) = 0
-                Next
                 open_file()
 
             Else
@@ -328,9 +324,7 @@ Public Class Form1
         Dim file_name As String = Now.ToString("yyyy-MM-dd HH-mm-ss")
 
         For themcounter As Integer = 0 To 7
-            ' An offset of 0 reads as False here, so only slots with a nonzero recorded offset are
-            ' written.
-            If saveoffsets(themcounter) Then
+            If themcounter < saveslotsdetected Then
 
                 If halfpatched(themcounter) = 1 Then
                     halfcounter = "-halfpatched"
@@ -447,6 +441,8 @@ Public Class Form1
         ' task2 treats -1 as the end of the list, so every entry must be reset before a new scan.
         For counter1 As Integer = 0 To 7
             savedata(counter1) = -1
+            saveoffsets(counter1) = 0
+            halfpatched(counter1) = 0
         Next
 
         Dim casecounter As Integer = 0

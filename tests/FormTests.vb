@@ -1,4 +1,3 @@
-Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports bootleg_gba_sav
 
@@ -140,6 +139,53 @@ Public Class FormTests
         Assert.Equal("Drag in an appropriate .gba or .bin!", shownMessage)
         Assert.False(Control("ExtractB").Enabled)
         Assert.False(Control("InjectB").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub ExtractWritesEveryFoundSaveMirroringHalfOnes()
+        Dim file As String = Image("game.gba", 524288, {0, &H40000}, &H40000)
+        Dim data As Byte() = IO.File.ReadAllBytes(file)
+        Search(file)
+        DirectCast(Control("ExtractB"), Button).PerformClick()
+
+        Dim saves As String() = Directory.GetFiles(folder, "*.sav").Select(AddressOf Path.GetFileName).OrderBy(Function(n) n).ToArray()
+        Assert.Equal(2, saves.Length)
+        Assert.Matches("^save0-\d{4}-\d\d-\d\d \d\d-\d\d-\d\d-0x0\.sav$", saves(0))
+        Assert.Matches("^save1-\d{4}-\d\d-\d\d \d\d-\d\d-\d\d-0x40000-halfpatched\.sav$", saves(1))
+        Assert.Equal(Slice(data, 0, 131072), IO.File.ReadAllBytes(Path.Combine(folder, saves(0))))
+        Dim lower As Byte() = Slice(data, &H40000, 65536)
+        Assert.Equal(lower.Concat(lower), IO.File.ReadAllBytes(Path.Combine(folder, saves(1))))
+        Assert.Equal("Extraction done!" & Done, Control("Label1").Text)
+    End Sub
+
+    <Fact>
+    Public Sub DropClearsThePreviousImagesHalfFlags()
+        Search(Image("half.gba", 262144, {0}, 0))
+        Search(Image("full.gba", 262144, {0}))
+        DirectCast(Control("ExtractB"), Button).PerformClick()
+
+        Assert.Matches("-0x0\.sav$", Directory.GetFiles(folder, "*.sav").Single())
+    End Sub
+
+    <Fact>
+    Public Sub InjectBacksUpThenWritesTheSaveIntoEveryArea()
+        Dim file As String = Image("game.gba", 1048576, {&H40000, &HA0000}, &HA0000)
+        Dim before As Byte() = IO.File.ReadAllBytes(file)
+        Dim save(131071) As Byte
+        For i As Integer = 0 To 131071
+            save(i) = CByte(i * 7 Mod 256)
+        Next
+        IO.File.WriteAllBytes(Path.Combine(folder, "mine.sav"), save)
+        Search(file)
+        Answer(Path.Combine(folder, "mine.sav"))
+        DirectCast(Control("InjectB"), Button).PerformClick()
+
+        Assert.Equal(before, IO.File.ReadAllBytes(Path.Combine(folder, "game.bak")))
+        Dim expected As Byte() = before.ToArray()
+        Array.Copy(save, 0, expected, &H40000, 65536)
+        Array.Copy(save, 0, expected, &HA0000, 65536)
+        Assert.Equal(expected, IO.File.ReadAllBytes(file))
+        Assert.Equal("Injection complete!" & Done, Control("Label1").Text)
     End Sub
 
 End Class
