@@ -55,7 +55,8 @@ Public Class FormTests
         Return file
     End Function
 
-    ' Answers the next modal dialog from a timer: the file name, if any, then its accept button.
+    ' Answers the next modal dialog from a timer: the file name, if any, then its accept button;
+    ' a message box's text (Mono's msgbox_text) is kept in shownMessage.
     Private Sub Answer(Optional file As String = Nothing)
         Dim timer As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler timer.Tick,
