@@ -78,12 +78,11 @@ Public Class Form1
 
         file_name_in = filePaths(0)
 
-        ' The match is a substring anywhere in the path, not the extension alone, and both tests
-        ' can pass for one path.
+        ' The match is a substring anywhere in the path, not the extension alone; a path that
+        ' holds both is opened once.
         If file_name_in.Contains(".gba") Then
             open_file()
-        End If
-        If file_name_in.Contains(".bin") Then
+        ElseIf file_name_in.Contains(".bin") Then
             open_file()
         End If
         If file_name_in.Contains(".sav") Then
@@ -207,11 +206,11 @@ Public Class Form1
             Try
                 loc5 = byterotator + 4094
                 savepartition1 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 0
+                loc5 = byterotator + 4094 + 4096
                 savepartition2 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 12288
+                loc5 = byterotator + 4094 + 8192
                 savepartition3 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 16384
+                loc5 = byterotator + 4094 + 12288
                 savepartition4 = BitConverter.ToUInt16(loadedrom, loc5)
                 loc5 = byterotator + 4094 + 16384
                 savepartition5 = BitConverter.ToUInt16(loadedrom, loc5)
@@ -230,10 +229,11 @@ Public Class Form1
         If savecount < 8 Then
             If testvalue = 0 Then
                 ' A match needs the same word in every sampled block, that word neither 0 nor 255,
-                ' and every partition word 0.
+                ' every partition word 0, and the save's whole 128 KiB inside the image.
                 If savevalue1 = savevalue2 AndAlso savevalue2 = savevalue3 AndAlso
                     savevalue1 <> 0 AndAlso savevalue1 <> 255 AndAlso _
-                    savepartition1 = savepartition2 AndAlso savepartition2 = savepartition3 AndAlso savepartition1 = 0 Then
+                    savepartition1 = savepartition2 AndAlso savepartition2 = savepartition3 AndAlso savepartition1 = 0 AndAlso
+                    byterotator - 12288 + 131072 <= datasize Then
 
 
                     savecounter += 1
@@ -265,14 +265,14 @@ Public Class Form1
                 savepartition1 = savepartition2 AndAlso savepartition2 = savepartition3 AndAlso _
                 savepartition3 = savepartition4 AndAlso savepartition4 = savepartition5 AndAlso _
                 savepartition5 = savepartition6 AndAlso savepartition6 = savepartition7 AndAlso _
-                savepartition7 = savepartition8 AndAlso savepartition1 = 0 Then
+                savepartition7 = savepartition8 AndAlso savepartition1 = 0 AndAlso
+                byterotator + 131072 <= datasize Then
 
 
                     savedata(savecount) = byterotator
                     savecounter += 1
 
-                    ' A save is only counted when its whole 128 KiB ends before the end of the
-                    ' image.
+                    ' The scan resumes past the save unless the save ends at the end of the image.
                     If byterotator + 131072 < datasize Then
                         byterotator = byterotator + 131072 - 1
                     Else
@@ -399,8 +399,8 @@ Public Class Form1
             End If
         Next
         ' If any slot was half-patched, only the first 64 KiB (bytes 0 to 65535) of the chosen
-        ' save goes into each slot; otherwise all 128 KiB. The save file must be at least that
-        ' long or the copy throws.
+        ' save goes into each slot; otherwise all 128 KiB. A shorter save file fills only its own
+        ' length.
         If halfpatched1 > 0 Then
             magicnumber = 65535
         Else
@@ -410,7 +410,7 @@ Public Class Form1
         ' Found slots fill saveoffsets from index 0 with no gaps, because task2 stops at the first
         ' -1, so the first saveslotsdetected entries are exactly the slots.
         For magic0 As Integer = 0 To saveslotsdetected - 1
-            For magic1 As Integer = 0 To magicnumber
+            For magic1 As Integer = 0 To Math.Min(magicnumber, loadedsave.Length - 1)
                 loadedrom(saveoffsets(magic0) + magic1) = loadedsave(magic1)
             Next
         Next
@@ -444,6 +444,10 @@ Public Class Form1
             saveoffsets(counter1) = 0
             halfpatched(counter1) = 0
         Next
+        ' The quick search's words slide on from the last scan, so the two older ones are cleared
+        ' as after a found save.
+        savevalue2 = 0
+        savevalue3 = 0
 
         Dim casecounter As Integer = 0
 

@@ -32,15 +32,15 @@ Public Class FormTests
         Directory.Delete(folder, True)
     End Sub
 
-    ' Filler bytes, with every 4 KiB block of each area carrying the same word at 4088 and 0 at
-    ' 4094; a half area has both 8-byte runs at 0x10000 and 0x10010 all 0xFF.
+    ' Filler bytes, with every 4 KiB block of each area inside the image carrying the same word
+    ' at 4088 and 0 at 4094; a half area has both 8-byte runs at 0x10000 and 0x10010 all 0xFF.
     Private Function Image(name As String, size As Integer, areas As Integer(), Optional half As Integer = -1) As String
         Dim data(size - 1) As Byte
         For i As Integer = 0 To size - 1
             data(i) = CByte(i Mod 251)
         Next
         For Each area As Integer In areas
-            For block As Integer = area To area + 131071 Step 4096
+            For block As Integer = area To Math.Min(area + 131071, size - 1) Step 4096
                 data(block + 4088) = &H34 : data(block + 4089) = &H12
                 data(block + 4094) = 0 : data(block + 4095) = 0
             Next
@@ -114,11 +114,18 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub DropListsAreasBackToBackAndAtTheEnd()
+    Public Sub DropListsAreasBackToBackAndAtTheEndButNoneCutShort()
         Search(Image("game.bin", 1048576, {&H40000, &H60000, &HE0000}))
 
         Assert.Equal("3 save(s) found: 0x0040000, 0x0060000, 0x00E0000.", Control("FoundLabel").Text)
         Assert.Equal("Loading done!" & Done, Control("Label1").Text)
+
+        Search(Image("cut.bin", &H50000, {0, &H40000}))
+        Assert.Equal("1 save(s) found: 0x0000000.", Control("FoundLabel").Text)
+
+        DirectCast(Control("CheckBox1"), RadioButton).Checked = True
+        Search(Image("full.bin", &H30000, {0, &H20000}))
+        Assert.Equal("1 save(s) found: 0x0000000.", Control("FoundLabel").Text)
     End Sub
 
     <Fact>
@@ -187,6 +194,16 @@ Public Class FormTests
         Array.Copy(save, 0, expected, &HA0000, 65536)
         Assert.Equal(expected, IO.File.ReadAllBytes(file))
         Assert.Equal("Injection complete!" & Done, Control("Label1").Text)
+
+        file = Image("full.gba", 262144, {0})
+        before = IO.File.ReadAllBytes(file)
+        IO.File.WriteAllBytes(Path.Combine(folder, "short.sav"), Slice(save, 0, 65536))
+        Search(file)
+        Answer(Path.Combine(folder, "short.sav"))
+        DirectCast(Control("InjectB"), Button).PerformClick()
+
+        Array.Copy(save, 0, before, 0, 65536)
+        Assert.Equal(before, IO.File.ReadAllBytes(file))
     End Sub
 
 End Class
