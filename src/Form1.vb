@@ -131,26 +131,26 @@ Public Class Form1
         End With
 
     End Sub
-    Public Sub operations(ByVal testvalue As Integer)
+    Public Sub operations(ByVal searchmode As Integer)
 
-        Dim loc5 As Integer = 0
-        If testvalue = 0 Then
+        Dim readoffset As Integer = 0
+        If searchmode = 0 Then
             ' Reads the word 8 bytes before this 4 KiB boundary, which is offset 4088 of the block
             ' just ended. Each call slides the values down one place, so a match needs three
             ' consecutive blocks with the same word.
-            loc5 = byterotator - 16 + 8
+            readoffset = byterotator - 16 + 8
             ' Near the end of the image ToUInt16 throws; the sub then returns without testing for
             ' a match.
             Try
                 If byterotator < 4096 Then
-                    savevalue3 = BitConverter.ToUInt16(loadedrom, loc5)
+                    savevalue3 = BitConverter.ToUInt16(loadedrom, readoffset)
                 ElseIf byterotator < 8192 Then
                     savevalue2 = savevalue3
-                    savevalue3 = BitConverter.ToUInt16(loadedrom, loc5)
+                    savevalue3 = BitConverter.ToUInt16(loadedrom, readoffset)
                 Else
                     savevalue1 = savevalue2
                     savevalue2 = savevalue3
-                    savevalue3 = BitConverter.ToUInt16(loadedrom, loc5)
+                    savevalue3 = BitConverter.ToUInt16(loadedrom, readoffset)
                 End If
             Catch ex As Exception
                 Exit Sub
@@ -160,22 +160,22 @@ Public Class Form1
             Try
                 ' Full search samples offset 4088 of eight consecutive 4 KiB blocks starting at
                 ' this byte, and tries this at every byte.
-                loc5 = byterotator + 4088
-                savevalue1 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4088 + 4096
-                savevalue2 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4088 + 8192
-                savevalue3 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4088 + 12288
-                savevalue4 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4088 + 16384
-                savevalue5 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4088 + 20480
-                savevalue6 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4088 + 24576
-                savevalue7 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4088 + 28672
-                savevalue8 = BitConverter.ToUInt16(loadedrom, loc5)
+                readoffset = byterotator + 4088
+                savevalue1 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4088 + 4096
+                savevalue2 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4088 + 8192
+                savevalue3 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4088 + 12288
+                savevalue4 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4088 + 16384
+                savevalue5 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4088 + 20480
+                savevalue6 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4088 + 24576
+                savevalue7 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4088 + 28672
+                savevalue8 = BitConverter.ToUInt16(loadedrom, readoffset)
             Catch ex As Exception
                 Exit Sub
             End Try
@@ -185,18 +185,18 @@ Public Class Form1
             'place a breakpoint here for debugging
         End If
 
-        If testvalue = 0 Then
-            loc5 = byterotator - 16 + 14
+        If searchmode = 0 Then
+            readoffset = byterotator - 16 + 14
             Try
                 If byterotator < 4096 Then
-                    savepartition3 = BitConverter.ToUInt16(loadedrom, loc5)
+                    savepartition3 = BitConverter.ToUInt16(loadedrom, readoffset)
                 ElseIf byterotator < 8192 Then
                     savepartition2 = savepartition3
-                    savepartition3 = BitConverter.ToUInt16(loadedrom, loc5)
+                    savepartition3 = BitConverter.ToUInt16(loadedrom, readoffset)
                 Else
                     savepartition1 = savepartition2
                     savepartition2 = savepartition3
-                    savepartition3 = BitConverter.ToUInt16(loadedrom, loc5)
+                    savepartition3 = BitConverter.ToUInt16(loadedrom, readoffset)
                 End If
             Catch ex As Exception
                 Exit Sub
@@ -204,22 +204,22 @@ Public Class Form1
 
         Else
             Try
-                loc5 = byterotator + 4094
-                savepartition1 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 4096
-                savepartition2 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 8192
-                savepartition3 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 12288
-                savepartition4 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 16384
-                savepartition5 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 20480
-                savepartition6 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 24576
-                savepartition7 = BitConverter.ToUInt16(loadedrom, loc5)
-                loc5 = byterotator + 4094 + 28672
-                savepartition8 = BitConverter.ToUInt16(loadedrom, loc5)
+                readoffset = byterotator + 4094
+                savepartition1 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4094 + 4096
+                savepartition2 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4094 + 8192
+                savepartition3 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4094 + 12288
+                savepartition4 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4094 + 16384
+                savepartition5 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4094 + 20480
+                savepartition6 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4094 + 24576
+                savepartition7 = BitConverter.ToUInt16(loadedrom, readoffset)
+                readoffset = byterotator + 4094 + 28672
+                savepartition8 = BitConverter.ToUInt16(loadedrom, readoffset)
             Catch ex As Exception
                 Exit Sub
             End Try
@@ -227,7 +227,7 @@ Public Class Form1
 
         ' Only eight slots can be recorded; past that the scan keeps reading but records nothing.
         If savecount < 8 Then
-            If testvalue = 0 Then
+            If searchmode = 0 Then
                 ' A match needs the same word in every sampled block, that word neither 0 nor 255,
                 ' every partition word 0, and the save's whole 128 KiB inside the image.
                 If savevalue1 = savevalue2 AndAlso savevalue2 = savevalue3 AndAlso
