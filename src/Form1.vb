@@ -292,26 +292,26 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' ii is the slot index whose halfpatched flag is set.
+    ''' slot is the index whose halfpatched flag is set.
     ''' </summary>
-    Public Function ifhalf(ByVal savex As Byte(), ByVal ii As Integer)
+    Public Function ifhalf(ByVal save As Byte(), ByVal slot As Integer)
 
         ' Both 8-byte runs at 0x10000 and 0x10010 being all 0xFF marks a save that fills only its
         ' first 64 KiB; the lower half is then mirrored into the upper so the file is a full 128
         ' KiB.
-        If BitConverter.ToInt64(savex, 65536) = -1 AndAlso BitConverter.ToInt64(savex, 65552) = -1 Then
+        If BitConverter.ToInt64(save, 65536) = -1 AndAlso BitConverter.ToInt64(save, 65552) = -1 Then
             'this is a half patched save file
-            For area3 As Integer = 0 To 65535
-                savex(area3 + 65536) = savex(area3)
+            For offset As Integer = 0 To 65535
+                save(offset + 65536) = save(offset)
             Next
             halfcounter = "-halfpatched"
-            halfpatched(ii) = 1
+            halfpatched(slot) = 1
         Else
             'this is a full size save file
         End If
 
         ' Returns the same array it was given, changed in place.
-        ifhalf = savex
+        ifhalf = save
     End Function
     Private Sub ExtractB_Click(sender As Object, e As EventArgs) Handles ExtractB.Click
 
