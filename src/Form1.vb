@@ -321,34 +321,34 @@ Public Class Form1
             Exit Sub
         End If
 
-        Dim file_name As String = Now.ToString("yyyy-MM-dd HH-mm-ss")
+        Dim timestamp As String = Now.ToString("yyyy-MM-dd HH-mm-ss")
 
-        For themcounter As Integer = 0 To 7
-            If themcounter < saveslotsdetected Then
+        For slot As Integer = 0 To 7
+            If slot < saveslotsdetected Then
 
-                If halfpatched(themcounter) = 1 Then
+                If halfpatched(slot) = 1 Then
                     halfcounter = "-halfpatched"
                 Else
                     halfcounter = ""
                 End If
 
-                Select Case themcounter
+                Select Case slot
                     Case 0
-                        System.IO.File.WriteAllBytes(directory_path & "\save0-" & file_name & "-0x" & Hex(savedata(themcounter)) & halfcounter & ".sav", save0)
+                        System.IO.File.WriteAllBytes(directory_path & "\save0-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save0)
                     Case 1
-                        System.IO.File.WriteAllBytes(directory_path & "\save1-" & file_name & "-0x" & Hex(savedata(themcounter)) & halfcounter & ".sav", save1)
+                        System.IO.File.WriteAllBytes(directory_path & "\save1-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save1)
                     Case 2
-                        System.IO.File.WriteAllBytes(directory_path & "\save2-" & file_name & "-0x" & Hex(savedata(themcounter)) & halfcounter & ".sav", save2)
+                        System.IO.File.WriteAllBytes(directory_path & "\save2-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save2)
                     Case 3
-                        System.IO.File.WriteAllBytes(directory_path & "\save3-" & file_name & "-0x" & Hex(savedata(themcounter)) & halfcounter & ".sav", save3)
+                        System.IO.File.WriteAllBytes(directory_path & "\save3-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save3)
                     Case 4
-                        System.IO.File.WriteAllBytes(directory_path & "\save4-" & file_name & "-0x" & Hex(savedata(themcounter)) & halfcounter & ".sav", save4)
+                        System.IO.File.WriteAllBytes(directory_path & "\save4-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save4)
                     Case 5
-                        System.IO.File.WriteAllBytes(directory_path & "\save5-" & file_name & "-0x" & Hex(savedata(themcounter)) & halfcounter & ".sav", save5)
+                        System.IO.File.WriteAllBytes(directory_path & "\save5-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save5)
                     Case 6
-                        System.IO.File.WriteAllBytes(directory_path & "\save6-" & file_name & "-0x" & Hex(savedata(themcounter)) & halfcounter & ".sav", save6)
+                        System.IO.File.WriteAllBytes(directory_path & "\save6-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save6)
                     Case 7
-                        System.IO.File.WriteAllBytes(directory_path & "\save7-" & file_name & "-0x" & Hex(savedata(themcounter)) & halfcounter & ".sav", save7)
+                        System.IO.File.WriteAllBytes(directory_path & "\save7-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save7)
                 End Select
 
             End If
