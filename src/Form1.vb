@@ -375,7 +375,7 @@ Public Class Form1
         ' injection from this session, and it is written even if the dialog below is cancelled.
         IO.File.WriteAllBytes(IO.Path.ChangeExtension(file_name_in, "bak"), loadedrom)
 
-        Dim magicreader As String = ""
+        Dim save_name_in As String = ""
 
         OpenFileDialog2.FileName = ""
         OpenFileDialog2.Title = "Choose Save File To Import"
@@ -383,35 +383,35 @@ Public Class Form1
 
         With OpenFileDialog2
             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
-                magicreader = OpenFileDialog2.FileName
+                save_name_in = OpenFileDialog2.FileName
             Else
                 Exit Sub
             End If
         End With
 
-        loadedsave = IO.File.ReadAllBytes(magicreader)
+        loadedsave = IO.File.ReadAllBytes(save_name_in)
 
-        Dim magicnumber As Integer = 0
-        Dim halfpatched1 As Integer = 0
-        For magic1 As Integer = 0 To 7
-            If halfpatched(magic1) > 0 Then
-                halfpatched1 += 1
+        Dim lastbyte As Integer = 0
+        Dim halfpatchedcount As Integer = 0
+        For slot As Integer = 0 To 7
+            If halfpatched(slot) > 0 Then
+                halfpatchedcount += 1
             End If
         Next
         ' If any slot was half-patched, only the first 64 KiB (bytes 0 to 65535) of the chosen
         ' save goes into each slot; otherwise all 128 KiB. A shorter save file fills only its own
         ' length.
-        If halfpatched1 > 0 Then
-            magicnumber = 65535
+        If halfpatchedcount > 0 Then
+            lastbyte = 65535
         Else
-            magicnumber = 131071
+            lastbyte = 131071
         End If
 
         ' Found slots fill saveoffsets from index 0 with no gaps, because task2 stops at the first
         ' -1, so the first saveslotsdetected entries are exactly the slots.
-        For magic0 As Integer = 0 To saveslotsdetected - 1
-            For magic1 As Integer = 0 To Math.Min(magicnumber, loadedsave.Length - 1)
-                loadedrom(saveoffsets(magic0) + magic1) = loadedsave(magic1)
+        For slot As Integer = 0 To saveslotsdetected - 1
+            For save_offset As Integer = 0 To Math.Min(lastbyte, loadedsave.Length - 1)
+                loadedrom(saveoffsets(slot) + save_offset) = loadedsave(save_offset)
             Next
         Next
 
