@@ -543,37 +543,37 @@ Public Class Form1
 
     Async Function task2() As Task
 
-        Dim magic_counter1 As Integer = 0
+        Dim rom_offset As Integer = 0
 
         For savedata_search As Integer = 0 To 7
 
             If savedata(savedata_search) <> -1 Then
-                For magic_counter2 As Integer = 0 To 131071
+                For save_offset As Integer = 0 To 131071
 
-                    magic_counter1 = savedata(savedata_search) + magic_counter2
+                    rom_offset = savedata(savedata_search) + save_offset
 
                     If savedata_search = 0 Then
-                        save0(magic_counter2) = loadedrom(magic_counter1)
+                        save0(save_offset) = loadedrom(rom_offset)
                     ElseIf savedata_search = 1 Then
-                        save1(magic_counter2) = loadedrom(magic_counter1)
+                        save1(save_offset) = loadedrom(rom_offset)
                     ElseIf savedata_search = 2 Then
-                        save2(magic_counter2) = loadedrom(magic_counter1)
+                        save2(save_offset) = loadedrom(rom_offset)
                     ElseIf savedata_search = 3 Then
-                        save3(magic_counter2) = loadedrom(magic_counter1)
+                        save3(save_offset) = loadedrom(rom_offset)
                     ElseIf savedata_search = 4 Then
-                        save4(magic_counter2) = loadedrom(magic_counter1)
+                        save4(save_offset) = loadedrom(rom_offset)
                     ElseIf savedata_search = 5 Then
-                        save5(magic_counter2) = loadedrom(magic_counter1)
+                        save5(save_offset) = loadedrom(rom_offset)
                     ElseIf savedata_search = 6 Then
-                        save6(magic_counter2) = loadedrom(magic_counter1)
+                        save6(save_offset) = loadedrom(rom_offset)
                     ElseIf savedata_search = 7 Then
-                        save7(magic_counter2) = loadedrom(magic_counter1)
+                        save7(save_offset) = loadedrom(rom_offset)
                     End If
 
 
                     ' After the last byte of the slot is copied, the slot is checked for a
                     ' half-size save and counted.
-                    If magic_counter2 = 131071 Then
+                    If save_offset = 131071 Then
                         halfcounter = ""
                         If savedata_search = 0 Then
                             save0 = ifhalf(save0, savedata_search)
