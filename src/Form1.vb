@@ -39,7 +39,7 @@ Public Class Form1
     Public save7(131071) As Byte
     Public loadedsave(131071) As Byte
     Public loadedrom As Byte()
-    Public halfcounter As String = ""
+    Public halfsuffix As String = ""
 
     Public datasize As Integer = 0
     Public savecount As Integer = 0
@@ -304,7 +304,7 @@ Public Class Form1
             For offset As Integer = 0 To 65535
                 save(offset + 65536) = save(offset)
             Next
-            halfcounter = "-halfpatched"
+            halfsuffix = "-halfpatched"
             halfpatched(slot) = 1
         Else
             'this is a full size save file
@@ -327,28 +327,28 @@ Public Class Form1
             If slot < saveslotsdetected Then
 
                 If halfpatched(slot) = 1 Then
-                    halfcounter = "-halfpatched"
+                    halfsuffix = "-halfpatched"
                 Else
-                    halfcounter = ""
+                    halfsuffix = ""
                 End If
 
                 Select Case slot
                     Case 0
-                        System.IO.File.WriteAllBytes(directory_path & "\save0-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save0)
+                        System.IO.File.WriteAllBytes(directory_path & "\save0-" & timestamp & "-0x" & Hex(savedata(slot)) & halfsuffix & ".sav", save0)
                     Case 1
-                        System.IO.File.WriteAllBytes(directory_path & "\save1-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save1)
+                        System.IO.File.WriteAllBytes(directory_path & "\save1-" & timestamp & "-0x" & Hex(savedata(slot)) & halfsuffix & ".sav", save1)
                     Case 2
-                        System.IO.File.WriteAllBytes(directory_path & "\save2-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save2)
+                        System.IO.File.WriteAllBytes(directory_path & "\save2-" & timestamp & "-0x" & Hex(savedata(slot)) & halfsuffix & ".sav", save2)
                     Case 3
-                        System.IO.File.WriteAllBytes(directory_path & "\save3-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save3)
+                        System.IO.File.WriteAllBytes(directory_path & "\save3-" & timestamp & "-0x" & Hex(savedata(slot)) & halfsuffix & ".sav", save3)
                     Case 4
-                        System.IO.File.WriteAllBytes(directory_path & "\save4-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save4)
+                        System.IO.File.WriteAllBytes(directory_path & "\save4-" & timestamp & "-0x" & Hex(savedata(slot)) & halfsuffix & ".sav", save4)
                     Case 5
-                        System.IO.File.WriteAllBytes(directory_path & "\save5-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save5)
+                        System.IO.File.WriteAllBytes(directory_path & "\save5-" & timestamp & "-0x" & Hex(savedata(slot)) & halfsuffix & ".sav", save5)
                     Case 6
-                        System.IO.File.WriteAllBytes(directory_path & "\save6-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save6)
+                        System.IO.File.WriteAllBytes(directory_path & "\save6-" & timestamp & "-0x" & Hex(savedata(slot)) & halfsuffix & ".sav", save6)
                     Case 7
-                        System.IO.File.WriteAllBytes(directory_path & "\save7-" & timestamp & "-0x" & Hex(savedata(slot)) & halfcounter & ".sav", save7)
+                        System.IO.File.WriteAllBytes(directory_path & "\save7-" & timestamp & "-0x" & Hex(savedata(slot)) & halfsuffix & ".sav", save7)
                 End Select
 
             End If
@@ -574,7 +574,7 @@ Public Class Form1
                     ' After the last byte of the slot is copied, the slot is checked for a
                     ' half-size save and counted.
                     If save_offset = 131071 Then
-                        halfcounter = ""
+                        halfsuffix = ""
                         If savedata_search = 0 Then
                             save0 = ifhalf(save0, savedata_search)
                         ElseIf savedata_search = 1 Then
