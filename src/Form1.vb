@@ -449,8 +449,6 @@ Public Class Form1
         savevalue2 = 0
         savevalue3 = 0
 
-        Dim casecounter As Integer = 0
-
         directory_path = System.IO.Path.GetDirectoryName(file_name_in)
         infoReader_in = My.Computer.FileSystem.GetFileInfo(file_name_in)
 
