@@ -28,8 +28,8 @@ Partial Class Form1
         Me.versionlabel = New System.Windows.Forms.Label()
         Me.Label1 = New System.Windows.Forms.Label()
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
-        Me.CheckBox2 = New System.Windows.Forms.RadioButton()
-        Me.CheckBox1 = New System.Windows.Forms.RadioButton()
+        Me.QuickSearchRadio = New System.Windows.Forms.RadioButton()
+        Me.FullSearchRadio = New System.Windows.Forms.RadioButton()
         Me.FoundLabel = New System.Windows.Forms.Label()
         Me.ExtractB = New System.Windows.Forms.Button()
         Me.InjectB = New System.Windows.Forms.Button()
@@ -79,30 +79,30 @@ Partial Class Form1
         Me.ProgressBar1.Size = New System.Drawing.Size(377, 38)
         Me.ProgressBar1.TabIndex = 680
         '
-        'CheckBox2
+        'QuickSearchRadio
         '
-        Me.CheckBox2.AutoSize = True
-        Me.CheckBox2.Checked = True
-        Me.CheckBox2.Location = New System.Drawing.Point(15, 205)
-        Me.CheckBox2.Name = "CheckBox2"
-        Me.CheckBox2.Size = New System.Drawing.Size(90, 17)
-        Me.CheckBox2.TabIndex = 681
-        Me.CheckBox2.TabStop = True
-        Me.CheckBox2.Text = "Quick Search"
-        Me.CheckBox2.UseVisualStyleBackColor = True
-        Me.CheckBox2.Visible = False
+        Me.QuickSearchRadio.AutoSize = True
+        Me.QuickSearchRadio.Checked = True
+        Me.QuickSearchRadio.Location = New System.Drawing.Point(15, 205)
+        Me.QuickSearchRadio.Name = "QuickSearchRadio"
+        Me.QuickSearchRadio.Size = New System.Drawing.Size(90, 17)
+        Me.QuickSearchRadio.TabIndex = 681
+        Me.QuickSearchRadio.TabStop = True
+        Me.QuickSearchRadio.Text = "Quick Search"
+        Me.QuickSearchRadio.UseVisualStyleBackColor = True
+        Me.QuickSearchRadio.Visible = False
         '
-        'CheckBox1
+        'FullSearchRadio
         '
-        Me.CheckBox1.AutoSize = True
-        Me.CheckBox1.Enabled = False
-        Me.CheckBox1.Location = New System.Drawing.Point(15, 228)
-        Me.CheckBox1.Name = "CheckBox1"
-        Me.CheckBox1.Size = New System.Drawing.Size(78, 17)
-        Me.CheckBox1.TabIndex = 682
-        Me.CheckBox1.Text = "Full Search"
-        Me.CheckBox1.UseVisualStyleBackColor = True
-        Me.CheckBox1.Visible = False
+        Me.FullSearchRadio.AutoSize = True
+        Me.FullSearchRadio.Enabled = False
+        Me.FullSearchRadio.Location = New System.Drawing.Point(15, 228)
+        Me.FullSearchRadio.Name = "FullSearchRadio"
+        Me.FullSearchRadio.Size = New System.Drawing.Size(78, 17)
+        Me.FullSearchRadio.TabIndex = 682
+        Me.FullSearchRadio.Text = "Full Search"
+        Me.FullSearchRadio.UseVisualStyleBackColor = True
+        Me.FullSearchRadio.Visible = False
         '
         'FoundLabel
         '
@@ -141,8 +141,8 @@ Partial Class Form1
         Me.Controls.Add(Me.InjectB)
         Me.Controls.Add(Me.ExtractB)
         Me.Controls.Add(Me.FoundLabel)
-        Me.Controls.Add(Me.CheckBox1)
-        Me.Controls.Add(Me.CheckBox2)
+        Me.Controls.Add(Me.FullSearchRadio)
+        Me.Controls.Add(Me.QuickSearchRadio)
         Me.Controls.Add(Me.ProgressBar1)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.versionlabel)
@@ -160,8 +160,8 @@ Partial Class Form1
     Friend WithEvents versionlabel As Label
     Friend WithEvents Label1 As Label
     Friend WithEvents ProgressBar1 As ProgressBar
-    Friend WithEvents CheckBox2 As RadioButton
-    Friend WithEvents CheckBox1 As RadioButton
+    Friend WithEvents QuickSearchRadio As RadioButton
+    Friend WithEvents FullSearchRadio As RadioButton
     Friend WithEvents FoundLabel As Label
     Friend WithEvents ExtractB As Button
     Friend WithEvents InjectB As Button

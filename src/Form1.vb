@@ -432,8 +432,8 @@ Public Class Form1
         OpenButton.Enabled = False
         ExtractB.Enabled = False
         InjectB.Enabled = False
-        CheckBox1.Enabled = False
-        CheckBox2.Enabled = False
+        FullSearchRadio.Enabled = False
+        QuickSearchRadio.Enabled = False
         ProgressBar1.Value = 0
         savecounter = 0
         saveslotsdetected = 0
@@ -470,9 +470,9 @@ Public Class Form1
 
         Await Task.WhenAll(tasks1)
 
-        CheckBox2.Enabled = True
+        QuickSearchRadio.Enabled = True
         OpenButton.Enabled = True
-        CheckBox1.Enabled = True
+        FullSearchRadio.Enabled = True
 
         Beep()
         ProgressBar1.Value = ProgressBar1.Maximum()
@@ -507,7 +507,7 @@ Public Class Form1
         For byterotator = 0 To datasize - 1
 
 
-            If CheckBox1.Checked = False Then
+            If FullSearchRadio.Checked = False Then
                 ' Quick search only samples 4 KiB boundaries. The first is 4096, because the reads
                 ' reach up to 8 bytes back.
                 If byterotator > 16 AndAlso byterotator Mod 4096 = 0 Then

@@ -123,7 +123,7 @@ Public Class FormTests
         Search(Image("cut.bin", &H50000, {0, &H40000}))
         Assert.Equal("1 save(s) found: 0x0000000.", Control("FoundLabel").Text)
 
-        DirectCast(Control("CheckBox1"), RadioButton).Checked = True
+        DirectCast(Control("FullSearchRadio"), RadioButton).Checked = True
         Search(Image("full.bin", &H30000, {0, &H20000}))
         Assert.Equal("1 save(s) found: 0x0000000.", Control("FoundLabel").Text)
     End Sub
